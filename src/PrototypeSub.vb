@@ -1,0 +1,7 @@
+Module PrototypeSub
+
+    Public Sub PrototypeSubroutineTemplate()
+        Dim t As String = ""
+    End Sub
+
+End Module

@@ -1,0 +1,5 @@
+Module mdlTAPwrapper
+    Const conTAPerrorsNdx As Short = 0
+
+
+End Module
