@@ -34,8 +34,8 @@ Friend Class frmSMTPlogon
 
             ' SAVE IT
             With My.Settings
-                .Item("SMTPUserCode") = mstrSMTPUserName
-                .Item("SMTPpswd") = mstrSMTPpswd
+                .Item("SMTPUSERCODE") = mstrSMTPUserName
+                .Item("SMTPPSWD") = mstrSMTPpswd
                 .REFRESHSETTINGS = False ' has to be false so won't start over
                 .Save()
             End With

@@ -1,12 +1,13 @@
 Imports Microsoft.Win32
 ''' <summary>
-''' No Extension attribute is applied, so Contains is called as an ordinary function with the source
-''' string as its first argument.
+''' The Extension attribute lets Contains be called on a string, as in strX.Contains(y, comp), with
+''' that string as the source.
 ''' </summary>
 Module mdlExtensionMethods
     ' Recommended from VB.Net tips on CodeProject
     '  Make a new module  to add a "Contains" string function which is
     '      non-case-sensitive.
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Contains(ByVal source As String, ByVal toCheck As String, ByVal comp As StringComparison) As Boolean
         Dim MyStr = ""
         Dim ex As Exception

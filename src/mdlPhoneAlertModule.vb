@@ -217,9 +217,9 @@ Module mdlPhoneAlertModule
             End If
 
             Static bolNotificationMode As Boolean = False
+            bolNewCallListFormat = InStr(strEmailChosenFrom_ParamFile, mstrNewCallListStartOfEntryMarkerString.ToUpper) > 0
             If Not bolNotificationMode Then
                 bolNotificationMode = True
-                bolNewCallListFormat = InStr(strEmailChosenFrom_ParamFile, mstrNewCallListStartOfEntryMarkerString.ToUpper) > 0
                 If bolNewCallListFormat = True Then
                     strTemp = "Processing Advanced style Parameter file entries"
                     LogWrite(strTemp)
@@ -926,8 +926,8 @@ ExitPoint:
                     ' exist on the SMTP param record. Add this new values to the settings record so that
                     ' this SMTP authentication info will be retrieved AUTOMATICALLY when we restart
                     ' PhoneAlert.
-                    My.Settings("SMTPUserCode") = mstrSMTPUserName
-                    My.Settings("SMTPpswd") = mstrSMTPpswd
+                    My.Settings("SMTPUSERCODE") = mstrSMTPUserName
+                    My.Settings("SMTPPSWD") = mstrSMTPpswd
                     ' in order to ensure that the NEXT time we run PhoneAlert.EXE / LOADS, it will
                     ' RE_LOAD and use the most up-to-the-minute "settings values"
                     ' we must ensure the setting REFRESHSETTINGS is FALSE
@@ -1017,7 +1017,7 @@ ExitPoint:
     Function SendSMTPmail(ByRef strAlertMsg As String, _
                          ByRef EmailAddresses() As typDestinationAddress, _
                          ByVal intRecipientCount As Integer, _
-                         ByVal strErrMsgFromSendSMTP As String) As Boolean
+                         ByRef strErrMsgFromSendSMTP As String) As Boolean
 
 
         Dim strBCC_string As String
@@ -1070,7 +1070,7 @@ ExitPoint:
                     messageInstance.To.Add(EmailAddresses(ctr).addr)
                     strBCC_string = ""
                 End If
-                If mbolNoEmailBody Then messageInstance.Body = Nothing
+                messageInstance.Body = If(mbolNoEmailBody, "", strAlertMsg)
                 strTmp = "Alert Notification sent to:" & vbTab & EmailAddresses(ctr).addr & ":" & vbTab & strBCC_string
                 LogWrite(strTmp)
                 ctr = ctr + 1
@@ -1198,7 +1198,7 @@ ExitPoint:
 
                 If strTmp.ToUpper = "PORT#" Then
                     strTmp = GetToken("", x, " ")
-                    mintSMTPport = CInt(strTmp)
+                    If PortNumberChecker(strTmp) Then bolErrorsFound = True Else mintSMTPport = CInt(strTmp)
                     strFirstString = GetToken("", x, " /")
                 Else 'First substring is a username
                     strFirstString = strTmp

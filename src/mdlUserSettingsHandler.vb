@@ -64,7 +64,7 @@ Module mdlUserSettingsHandler
                         strDataFN = .FilePath
                         Dim iDirCtr As Integer
                         For iDirCtr = 1 To 3 '<== Path pieces for [\<version>], [\Company-Name], [\Company - App Name]
-                            strDataFN = strDataFN.Substring(0, InStrRev(strDataFN, "\", Len(strDataFN) - 1))
+                            strDataFN = strDataFN.Substring(0, InStrRev(strDataFN, IO.Path.DirectorySeparatorChar, Len(strDataFN) - 1))
                         Next
                         ' Don't include last file separator because we are starting our 
                         '  subsequent search starting one directory up from the CURRENT VERSION CONFIGUATION DIRECTORY
@@ -195,7 +195,7 @@ Module mdlUserSettingsHandler
                             ' Dropping the file name but keeping the separator gives this
                             ' version's folder. The folder may not exist yet when nothing has been
                             ' saved for this version.
-                            strCurrConfigDirName = strCurrConfigDirName.Substring(0, InStrRev(strCurrConfigDirName, "\", Len(strCurrConfigDirName) - 1))
+                            strCurrConfigDirName = strCurrConfigDirName.Substring(0, InStrRev(strCurrConfigDirName, IO.Path.DirectorySeparatorChar, Len(strCurrConfigDirName) - 1))
 
                             If Not IO.Directory.Exists(strCurrConfigDirName) Then
                                 IO.Directory.CreateDirectory(strCurrConfigDirName)

@@ -1,0 +1,60 @@
+Public Class AlertTests
+
+    <Fact>
+    Public Sub OriginalStyleAlert_IsMailedToItsRecipients()
+        RunOnUiThread(
+            Sub()
+                Using smtp = SimpleSmtpServer.Start(intSmtpPort)
+                    NewRun(strOldStyleCallList)
+                    Assert.NotEqual(-1S, ProcessParameters())
+                    Dim intCount As Short = 0
+
+                    Assert.False(AlertSend("DISK FULL on srv1", intCount))
+
+                    Assert.Equal(3S, intCount)
+                    Assert.Equal(1, smtp.ReceivedEmailCount)
+                    With smtp.ReceivedEmail(0)
+                        Assert.Equal("DISK FULL on srv1", .Headers("Subject"))
+                        Assert.Equal("phonealert@example.com", .FromAddress.Address)
+                        Assert.Equal("bob@example.com, dave@example.com", .Headers("To"))
+                        Assert.Equal("carol@example.com", Addresses(.BccAddresses))
+                        Assert.Equal("DISK FULL on srv1", .MessageParts(0).BodyData.Trim())
+                    End With
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NotText_ExcludesItsRecipient()
+        RunOnUiThread(
+            Sub()
+                Using smtp = SimpleSmtpServer.Start(intSmtpPort)
+                    NewRun(strOldStyleCallList)
+                    ProcessParameters()
+                    Dim intCount As Short = 0
+
+                    Assert.False(AlertSend("a TEST alert", intCount))
+
+                    Assert.Equal(2S, intCount)
+                    Assert.Equal("bob@example.com", smtp.ReceivedEmail(0).Headers("To"))
+                    Assert.Contains("Recipient ""dave@example.com"" skipped", LogText())
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NoEmailBody_SendsAnEmptyBody()
+        RunOnUiThread(
+            Sub()
+                Using smtp = SimpleSmtpServer.Start(intSmtpPort)
+                    NewRun("NOEMAILBODY" & vbCrLf & strOldStyleCallList)
+                    ProcessParameters()
+
+                    Assert.False(AlertSend("DISK FULL on srv1", 0))
+
+                    Assert.Equal("", smtp.ReceivedEmail(0).MessageParts(0).BodyData.Trim())
+                End Using
+            End Sub)
+    End Sub
+
+End Class
