@@ -126,7 +126,8 @@ ErrHandler:
 
     Private Sub mnuNoLogging_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNoLogging.Click
         mnuNoLogging.Checked = Not mnuNoLogging.Checked
-        ' Logged while logging is still on, as ProcessParameters does for the NOLOGGING option.
+        ' Logged with logging on, whichever way it is switched.
+        mbolNoLogging = False
         LogWrite("*  the ""NoLogging"" option has been " & If(mnuNoLogging.Checked, "SET", "CLEARED") & " from the Options menu", True)
         mbolNoLogging = mnuNoLogging.Checked
     End Sub
