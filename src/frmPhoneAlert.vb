@@ -27,11 +27,12 @@ Public Class frmPhoneAlert
             Me.Text = "PhoneAlert " & My.Application.Info.Version.ToString
             LogWrite(Me.Text, True, 0, 1)
 
-            ' A FormSize of "0, 0" means no size was saved yet, so the designer's size is kept.
+            CheckForPreviousVersionSettings(My.Application.Info.AssemblyName, My.Application.Info.Version.ToString)
+
+            ' Read after a previous version's settings are brought in. A FormSize of "0, 0" means no
+            ' size was saved yet, so the designer's size is kept.
             Me.Location = My.Settings.FormLocation
             If Not My.Settings.FormSize.IsEmpty Then Me.Size = My.Settings.FormSize
-
-            CheckForPreviousVersionSettings(My.Application.Info.AssemblyName, My.Application.Info.Version.ToString)
 
             If My.Settings.SMTPUSERCODE <> "" Then
                 mstrSMTPUserName = My.Settings.SMTPUSERCODE

@@ -132,18 +132,21 @@ Module mdlOldCallListProcessor
         Dim frmGenericMsgBox As New frmPseudoMsgBoxNew
 
         Dim bolNot As Boolean
+        Dim bolBCC As Boolean   'The ": BCC" of the record being read
         Dim validSyntax As Boolean
         Dim delimiter() As Char = {":"c}
 
         Dim EmailHashSetA As New HashSet(Of String)   'Contains the GOOD addresses whose "NOT" alert did not match
         Dim EmailHashSetC As New HashSet(Of String)   'Contains the addresses that will not get an email
         Dim EmailHashSetB As New HashSet(Of String)   'Contains the GOOD addresses that are sent directly
+        Dim EmailHashSetBCC As New HashSet(Of String)   'Contains the addresses in A whose record has ": BCC"
 
         While Not filParameter.EndOfStream
             Try
                 ' These flags must be cleared per record because GetAlertString and the quote
                 ' parsing only ever set them.
                 bolNot = False
+                bolBCC = False
                 validSyntax = False
 
                 rawLine = filParameter.ReadLine
@@ -204,7 +207,7 @@ Module mdlOldCallListProcessor
                     Case 2
                         rawEmailAddr = pra(0).Trim
                         If pra(1).Trim.ToUpper = "BCC" Then
-                            strEmailAddresses(intRecipientCount).BCC = True
+                            bolBCC = True
                         Else
                             rawAlert = pra(1)
                             If rawAlert.Length <> 0 Then GetAlertString(bolNot, rawAlert)
@@ -212,7 +215,7 @@ Module mdlOldCallListProcessor
                     Case 3
                         rawEmailAddr = pra(0).Trim
                         If pra(1).Trim.ToUpper = "BCC" Then
-                            strEmailAddresses(intRecipientCount).BCC = True
+                            bolBCC = True
                         Else
                             Throw New ApplicationException(" Error : BCC expected after first "":"" ")
                         End If
@@ -245,6 +248,7 @@ Module mdlOldCallListProcessor
                         Else
                             If Not IsValidEmail(rawEmailAddr) Then Throw New ApplicationException(FormatErrMsg(rawEmailAddr, intParamRecCount, bolHeadingPrinted))
                             EmailHashSetA.Add(rawEmailAddr)  'Just add to list, proceed with processing
+                            If bolBCC Then EmailHashSetBCC.Add(rawEmailAddr)
                         End If
                     Else
                         validSyntax = True
@@ -254,6 +258,7 @@ Module mdlOldCallListProcessor
                 If validSyntax Then
                     If Not IsValidEmail(rawEmailAddr) Then Throw New ApplicationException(FormatErrMsg(rawEmailAddr, intParamRecCount, bolHeadingPrinted))
                     strEmailAddresses(intRecipientCount).addr = rawEmailAddr
+                    strEmailAddresses(intRecipientCount).BCC = bolBCC
                     intRecipientCount += 1
                     ' Directly sent addresses are kept in B only for the overlap check after the
                     ' loop.
@@ -315,6 +320,7 @@ Module mdlOldCallListProcessor
             For Each Item As String In EmailHashSetA
                 ' Addresses from A follow the direct ones, in no guaranteed HashSet order.
                 strEmailAddresses(intRecipientCount).addr = Item
+                strEmailAddresses(intRecipientCount).BCC = EmailHashSetBCC.Contains(Item)
                 intRecipientCount += 1
             Next
 

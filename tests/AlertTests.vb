@@ -43,6 +43,27 @@ Public Class AlertTests
     End Sub
 
     <Fact>
+    Public Sub BccOfANotRecord_StaysWithItsOwnAddress()
+        RunOnUiThread(
+            Sub()
+                Using smtp = SimpleSmtpServer.Start(intSmtpPort)
+                    NewRun("SMTP localhost PORT# 587 alice/secret" & vbCrLf &
+                           "%E-mail address" & vbCrLf &
+                           "frank@example.com : BCC : NOT ""TEST""" & vbCrLf &
+                           "bob@example.com" & vbCrLf)
+                    ProcessParameters()
+                    Dim intCount As Short = 0
+
+                    Assert.False(AlertSend("DISK FULL", intCount))
+
+                    Assert.Equal("bob@example.com", smtp.ReceivedEmail(0).Headers("To"))
+                    Assert.Equal("frank@example.com", Addresses(smtp.ReceivedEmail(0).BccAddresses))
+                    Assert.Contains("frank@example.com:" & vbTab & "BCC", LogText())
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub NoEmailBody_SendsAnEmptyBody()
         RunOnUiThread(
             Sub()
