@@ -36,7 +36,7 @@ Public Class frmPhoneAlert
 
             If My.Settings.SMTPUSERCODE <> "" Then
                 mstrSMTPUserName = My.Settings.SMTPUSERCODE
-                mstrSMTPpswd = My.Settings.SMTPPSWD
+                mstrSMTPpswd = UnprotectPassword(My.Settings.SMTPPSWD)
                 mbolSavedSMTP_Credentials = True
             End If
 

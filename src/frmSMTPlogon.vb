@@ -35,7 +35,7 @@ Friend Class frmSMTPlogon
             ' SAVE IT
             With My.Settings
                 .Item("SMTPUSERCODE") = mstrSMTPUserName
-                .Item("SMTPPSWD") = mstrSMTPpswd
+                .Item("SMTPPSWD") = ProtectPassword(mstrSMTPpswd)
                 .REFRESHSETTINGS = False ' has to be false so won't start over
                 .Save()
             End With

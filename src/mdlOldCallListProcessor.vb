@@ -40,7 +40,7 @@ Module mdlOldCallListProcessor
     End Function
 
     ''' <summary>
-    ''' Strips a leading "-" or "NOT" from the alert text and then sets bolNot. It only ever sets
+    ''' Strips a leading "-" or "NOT " from the alert text and then sets bolNot. It only ever sets
     ''' bolNot to True, so the caller must reset it for each record. An ApplicationException is
     ''' rethrown so the per-record handler deals with it.
     ''' </summary>
@@ -52,7 +52,7 @@ Module mdlOldCallListProcessor
 
         Try
             Dim strTmp As String = strAlertString.Trim
-            If strTmp.StartsWith("-") Or strTmp.StartsWith("NOT", StringComparison.OrdinalIgnoreCase) Then
+            If strTmp.StartsWith("-") Or strTmp.StartsWith("NOT ", StringComparison.OrdinalIgnoreCase) Then
                 'Remove the "-" or the "NOT"
                 intDelta = If(strTmp.StartsWith("-"), 1, 3)
                 ' Example: "- DISK FULL" becomes "DISK FULL", and "NOT DISK FULL" becomes "DISK
@@ -181,18 +181,18 @@ Module mdlOldCallListProcessor
                     'in it,so the EOL can be preceded immediately by " or ". To limit how much I check I will check only the last 3 chars.
                     'Since a valid EOL with a "-" will have this form : XXX -"XXX. The "-" will have one blank between the XXX and the -
                     'A valid EOL with a "NOT" will have this form : XXX NOT "XXX. The "NOT" will have one blank between the XXX and the NOT
-                    bolNot = rawLine.Substring(rawLine.Length - 3).ToUpper = "NOT" Or rawLine.Substring(rawLine.Length - 1) = "-"
+                    bolNot = rawLine.ToUpper.EndsWith("NOT") Or rawLine.EndsWith("-")
 
                     If bolNot Then
                         rawLine = rawLine.Substring(0, rawLine.Length - 1).Trim
-                        If rawLine.Substring(rawLine.Length - 2).ToUpper = "NO" Then    'Skip the rest, this could be an account or name with NOT in it at the end
+                        If rawLine.ToUpper.EndsWith("NO") Then    'Skip the rest, this could be an account or name with NOT in it at the end
                             rawLine = rawLine.Substring(0, rawLine.Length - 2).Trim
                         End If
                     End If
 
                     ' The colon must come directly before the qualifier. Removing it leaves only
                     ' the address, plus an optional ":BCC", for the split below.
-                    If rawLine.Substring(rawLine.Length - 1) = ":" Then
+                    If rawLine.EndsWith(":") Then
                         rawLine = rawLine.Substring(0, rawLine.Length - 1).Trim
                     Else
                         Throw New ApplicationException(" The quoted alert string can only be preceded by ""-"" or ""NOT"". ")
@@ -221,6 +221,8 @@ Module mdlOldCallListProcessor
                         End If
                         rawAlert = pra(2)  'Split off the portion I want to evaluate
                         If rawAlert.Length <> 0 Then GetAlertString(bolNot, rawAlert)
+                    Case Else
+                        Throw New ApplicationException(" Error : more than two "":"" in the record ")
                 End Select
 
                 'At this point I will have a raw Alert (could be quoted), raw Email address, an indicator if I have a NOT (ignore) or not (evaluate)

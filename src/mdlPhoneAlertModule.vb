@@ -415,7 +415,7 @@ ErrHandler:
 
         ' The name has one-second resolution. A second file in the same second is refused by the
         ' existence check below.
-        strNewFileName = "ThisAlertFileCausedAnError_" & Format(Now, "yyyy_MM_dd ") & " " & Format(Now(), "hh.mm.ss") & ".txt"
+        strNewFileName = "ThisAlertFileCausedAnError_" & Format(Now, "yyyy_MM_dd ") & " " & Format(Now(), "HH.mm.ss") & ".txt"
         strNewFileName = strApplnPath & strFolderForErrorFiles & "\" & strNewFileName
 
         If Not IO.File.Exists(strFileToCopy) Then
@@ -927,7 +927,7 @@ ExitPoint:
                     ' this SMTP authentication info will be retrieved AUTOMATICALLY when we restart
                     ' PhoneAlert.
                     My.Settings("SMTPUSERCODE") = mstrSMTPUserName
-                    My.Settings("SMTPPSWD") = mstrSMTPpswd
+                    My.Settings("SMTPPSWD") = ProtectPassword(mstrSMTPpswd)
                     ' in order to ensure that the NEXT time we run PhoneAlert.EXE / LOADS, it will
                     ' RE_LOAD and use the most up-to-the-minute "settings values"
                     ' we must ensure the setting REFRESHSETTINGS is FALSE
@@ -978,6 +978,7 @@ ExitPoint:
         GoTo ExitPoint
 
 ErrPoint:
+        If tsTextInFile IsNot Nothing Then tsTextInFile.Close()
 
         If strErrMsg = "" Then
             If Err.Description <> "" Then
@@ -1081,9 +1082,12 @@ ExitPoint:
             SmtpClient.Send(messageInstance)
 
         Catch objSendFailExcept As System.Net.Mail.SmtpFailedRecipientsException
+            strErrMessage = objSendFailExcept.Message
             For i As Integer = 0 To objSendFailExcept.InnerExceptions.Length - 1
                 Dim status As System.Net.Mail.SmtpStatusCode = objSendFailExcept.InnerExceptions(i).StatusCode
+                strErrMessage &= vbCrLf & objSendFailExcept.InnerExceptions(i).FailedRecipient & " : " & status.ToString
             Next i
+            GoTo ErrHandler
 
         Catch objException As Exception
             strErrMessage = objException.Message
@@ -1102,14 +1106,14 @@ ExitPoint:
                         & "authentication on (logging in to) the SMTP server might not be valid." & vbCrLf _
                         & "Please check your logon credentials."
 
-                ' ctr still indexes the address whose Add failed, so that address is reported,
-                ' counted from 1.
+                ' Without a From address it is the EMAIL FROM ADDRESS that failed. Else ctr still
+                ' indexes the address whose Add failed, so that address is reported, counted from 1.
                 ElseIf .Contains("The specified string is not in the form required for an e-mail address.") Then
                     strErrMessage &= vbCrLf & vbCrLf _
                         & "The Email address that we tried to add is :" _
-                        & EmailAddresses(ctr).addr
+                        & If(messageInstance.From Is Nothing, mstrSMTPfromAddr, EmailAddresses(ctr).addr)
                     strErrMessage &= vbCrLf & vbCrLf _
-                        & "this is number " & ctr + 1 & " of the outgoing Email addresses."
+                        & "this is " & If(messageInstance.From Is Nothing, "the EMAIL FROM ADDRESS.", "number " & ctr + 1 & " of the outgoing Email addresses.")
                     If objException.InnerException IsNot Nothing Then
                         strErrMessage &= vbCrLf & vbCrLf & vbTab & objException.InnerException.ToString
                     End If
@@ -1174,13 +1178,14 @@ ExitPoint:
 
             ' Everything after the first "/" is taken as the password and logged as X's of the
             ' same length. For example, "SMTP host user/secret" is logged as "SMTP host user /
-            ' XXXXXX". A record without "/" is logged as it stands.
+            ' XXXXXX". In a record without "/" the word after the user name is the password, so
+            ' "SMTP host user secret" is logged as "SMTP host user XXXXXX".
             If strOrigInputRec.Contains("/") Then
                 Dim strArry(1) As String
                 strArry = Split(strOrigInputRec, "/", 2)
                 LogWrite(mconstrMarkInputRecs & strArry(0) & " / " & New String("X"c, strArry(1).Length))
             Else
-                LogWrite(mconstrMarkInputRecs & strOrigInputRec)
+                LogWrite(mconstrMarkInputRecs & Text.RegularExpressions.Regex.Replace(strOrigInputRec, "(?i)^(.*?SMTP +\S+ +(?:PORT# +\S+ +)?(?!PORT#)\S+ +)(.+)$", Function(m) m.Groups(1).Value & New String("X"c, m.Groups(2).Length)))
             End If
 
             If strInBuff.Length > 0 Then

@@ -292,6 +292,7 @@ bye:
                 End If
             End If
         End If
+        Return rtnResult
     End Function
 
     ' Function to generate a string containing all UserSettings in "Settings.Setting" name & value pairs.
@@ -433,6 +434,28 @@ bye:
         Return strMsg
     End Function
 
+    ''' <summary>
+    ''' The SMTP password is saved in the user settings encrypted for this Windows usercode (DPAPI),
+    ''' so a reader of the settings file cannot recover it.
+    ''' </summary>
+    Public Function ProtectPassword(ByVal strPassword As String) As String
+        Return Convert.ToBase64String(Security.Cryptography.ProtectedData.Protect(Text.Encoding.UTF8.GetBytes(strPassword), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser))
+    End Function
+
+    ''' <summary>
+    ''' A saved value that ProtectPassword did not make was saved as typed by a previous version,
+    ''' and is returned as it stands.
+    ''' </summary>
+    Public Function UnprotectPassword(ByVal strSaved As String) As String
+        Try
+            Return Text.Encoding.UTF8.GetString(Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(strSaved), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As FormatException
+            Return strSaved
+        Catch ex As Security.Cryptography.CryptographicException
+            Return strSaved
+        End Try
+    End Function
+
 
     '###############################################################################################################
     '###############################################################################################################
@@ -441,7 +464,7 @@ bye:
     Public Function VersionCompare(ByVal strVsn1 As String,
                                    ByVal strVsn2 As String,
                                    ByVal CompareType As VersionCompareTest) As Boolean
-        Dim MyStr As String = True
+        Dim MyStr As String = ""
         Dim ex As Exception
 
         Try

@@ -29,15 +29,18 @@ Public Class AlertTests
         RunOnUiThread(
             Sub()
                 Using smtp = SimpleSmtpServer.Start(intSmtpPort)
-                    NewRun(strOldStyleCallList)
+                    ' A text that only begins with the letters NOT is no NOT condition, and a NOT
+                    ' record without an address is reported while the records after it are read.
+                    NewRun(strOldStyleCallList & "-""TEST""" & vbCrLf & "erin@example.com : NOTICE" & vbCrLf)
                     ProcessParameters()
                     Dim intCount As Short = 0
 
-                    Assert.False(AlertSend("a TEST alert", intCount))
+                    Assert.False(AlertSend("a TEST alert on the SERVICE", intCount))
 
-                    Assert.Equal(2S, intCount)
-                    Assert.Equal("bob@example.com", smtp.ReceivedEmail(0).Headers("To"))
+                    Assert.Equal(3S, intCount)
+                    Assert.Equal("bob@example.com, erin@example.com", smtp.ReceivedEmail(0).Headers("To"))
                     Assert.Contains("Recipient ""dave@example.com"" skipped", LogText())
+                    Assert.Contains("The quoted alert string can only be preceded by", MessageWindowsText())
                 End Using
             End Sub)
     End Sub
@@ -59,6 +62,23 @@ Public Class AlertTests
                     Assert.Equal("bob@example.com", smtp.ReceivedEmail(0).Headers("To"))
                     Assert.Equal("frank@example.com", Addresses(smtp.ReceivedEmail(0).BccAddresses))
                     Assert.Contains("frank@example.com:" & vbTab & "BCC", LogText())
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ARecipientTheServerRefuses_MakesTheSendAnError()
+        RunOnUiThread(
+            Sub()
+                Using smtp = SimpleSmtpServer.Start(intSmtpPort)
+                    ' The test server refuses an address whose domain is shorter than five characters.
+                    NewRun(strOldStyleCallList & "eve@a.bc" & vbCrLf)
+                    ProcessParameters()
+
+                    Assert.True(AlertSend("DISK FULL", 0))
+
+                    Assert.Contains("eve@a.bc", MessageWindowsText())
+                    Assert.Contains("Error in procedure : ""SendSMTPmail""", LogText())
                 End Using
             End Sub)
     End Sub

@@ -12,12 +12,14 @@ Public Class LogonTests
                 My.Forms.frmSMTPlogon.btnSaveChanges.PerformClick()
                 My.Settings.Reload()
                 Assert.Equal("zoe", My.Settings.SMTPUSERCODE)
-                Assert.Equal("pw1", My.Settings.SMTPPSWD)
+                ' The password is not saved as typed.
+                Assert.DoesNotContain("pw1", My.Settings.SMTPPSWD)
                 Assert.Contains("SMTP user/pswd changed and saved", LogText())
 
                 My.Forms.frmPhoneAlert.Show()
 
                 Assert.True(mbolSavedSMTP_Credentials)
+                Assert.Equal("pw1", mstrSMTPpswd)
                 Assert.Contains("*  Saved SMTP credentials, user and password, will be used.", LogText())
                 Assert.Contains("PhoneAlert used UserName=zoe", LogText())
             End Sub)

@@ -28,7 +28,8 @@ Public Class ParameterTests
                 Assert.Equal(30, mintTimerMod)
                 ' Credentials of an SMTP record that parsed without errors are saved.
                 Assert.Equal("alice", My.Settings.SMTPUSERCODE)
-                Assert.Equal("secret", My.Settings.SMTPPSWD)
+                Assert.NotEqual("secret", My.Settings.SMTPPSWD)
+                Assert.Equal("secret", UnprotectPassword(My.Settings.SMTPPSWD))
                 Dim strLog As String = LogText()
                 Assert.Contains(">>>>>>  SMTP localhost PORT# 587 alice / XXXXXX", strLog)
                 Assert.DoesNotContain("secret", strLog)
@@ -43,7 +44,7 @@ Public Class ParameterTests
     Public Sub WrongRecords_AreCollectedInOneWindowAndTheStartReportsErrors()
         RunOnUiThread(
             Sub()
-                NewRun("SMTP localhost PORT# 587 alice/secret" & vbCrLf &
+                NewRun("SMTP localhost PORT# 587 alice secret" & vbCrLf &
                        "FOO BAR" & vbCrLf &
                        "WAKEUP INTERVAL 30" & vbCrLf &
                        "WAKEUP INTERVAL = 90000" & vbCrLf &
@@ -64,6 +65,9 @@ Public Class ParameterTests
                 ' With errors the SMTP record's credentials are not saved.
                 Assert.Equal("", My.Settings.SMTPUSERCODE)
                 Assert.Contains("SMTP username / password combination was not saved", LogText())
+                ' A password after a space is masked as one after "/" is.
+                Assert.Contains(">>>>>>  SMTP localhost PORT# 587 alice XXXXXX", LogText())
+                Assert.DoesNotContain("secret", LogText())
             End Sub)
     End Sub
 
@@ -75,6 +79,8 @@ Public Class ParameterTests
 
                 Assert.Equal(-1S, ProcessParameters())
                 Assert.Contains("Missing ""Notification"" Section separator record", MessageWindowsText())
+                ' The parameter file is let go, so it can be mended while the program runs.
+                File.OpenWrite(mstrParamFilePath).Close()
             End Sub)
     End Sub
 
