@@ -1179,13 +1179,15 @@ ExitPoint:
             ' Everything after the first "/" is taken as the password and logged as X's of the
             ' same length. For example, "SMTP host user/secret" is logged as "SMTP host user /
             ' XXXXXX". In a record without "/" the word after the user name is the password, so
-            ' "SMTP host user secret" is logged as "SMTP host user XXXXXX".
-            If strOrigInputRec.Contains("/") Then
+            ' "SMTP host user secret" is logged as "SMTP host user XXXXXX", and so is the "/" in
+            ' "SMTP host user sec/ret".
+            Dim strMaskedRec As String = Text.RegularExpressions.Regex.Replace(strOrigInputRec, "(?i)^(.*?SMTP +\S+ +(?:PORT# +\S+ +)?(?!PORT#)\S+ +)(.+)$", Function(m) m.Groups(1).Value & New String("X"c, m.Groups(2).Length))
+            If strMaskedRec.Contains("/") Then
                 Dim strArry(1) As String
-                strArry = Split(strOrigInputRec, "/", 2)
+                strArry = Split(strMaskedRec, "/", 2)
                 LogWrite(mconstrMarkInputRecs & strArry(0) & " / " & New String("X"c, strArry(1).Length))
             Else
-                LogWrite(mconstrMarkInputRecs & Text.RegularExpressions.Regex.Replace(strOrigInputRec, "(?i)^(.*?SMTP +\S+ +(?:PORT# +\S+ +)?(?!PORT#)\S+ +)(.+)$", Function(m) m.Groups(1).Value & New String("X"c, m.Groups(2).Length)))
+                LogWrite(mconstrMarkInputRecs & strMaskedRec)
             End If
 
             If strInBuff.Length > 0 Then

@@ -44,7 +44,7 @@ Public Class ParameterTests
     Public Sub WrongRecords_AreCollectedInOneWindowAndTheStartReportsErrors()
         RunOnUiThread(
             Sub()
-                NewRun("SMTP localhost PORT# 587 alice secret" & vbCrLf &
+                NewRun("SMTP localhost PORT# 587 alice secret/2" & vbCrLf &
                        "FOO BAR" & vbCrLf &
                        "WAKEUP INTERVAL 30" & vbCrLf &
                        "WAKEUP INTERVAL = 90000" & vbCrLf &
@@ -65,8 +65,8 @@ Public Class ParameterTests
                 ' With errors the SMTP record's credentials are not saved.
                 Assert.Equal("", My.Settings.SMTPUSERCODE)
                 Assert.Contains("SMTP username / password combination was not saved", LogText())
-                ' A password after a space is masked as one after "/" is.
-                Assert.Contains(">>>>>>  SMTP localhost PORT# 587 alice XXXXXX", LogText())
+                ' A password after a space is masked as one after "/" is, a "/" in it too.
+                Assert.Contains(">>>>>>  SMTP localhost PORT# 587 alice XXXXXXXX", LogText())
                 Assert.DoesNotContain("secret", LogText())
             End Sub)
     End Sub
