@@ -13,7 +13,7 @@ Public Class frmPseudoMsgBox
 
     '2. show it. when shown with .Show() it is not modal, so there must be a manual close operation.
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         ' Enter and Esc both press this button; with Show() its DialogResult does not close the
         ' form, so Close is needed.
         Me.Close()

@@ -398,18 +398,18 @@ ErrHandler:
 
         If Not IO.File.Exists(strApplnPath & strFolderForErrorFiles & "\ReadMe.txt") Then
             tsTextInFile = New IO.FileStream(strApplnPath & strFolderForErrorFiles & "\ReadMe.txt", IO.FileMode.Append, IO.FileAccess.Write, IO.FileShare.None)
-            Dim FileReader As New IO.StreamWriter(tsTextInFile)
-            FileReader.WriteLine("      If there are any files in this directory please")
-            FileReader.WriteLine("contact the vendor at (555) 010-0199. You can e-mail")
-            FileReader.WriteLine("the files to support@vendor.example.")
-            FileReader.WriteLine(" ")
-            FileReader.WriteLine("   Please also e-mail a copy of the PhoneAlert log file")
-            FileReader.WriteLine("that is located here :" & mstrLogFilePath)
-            FileReader.WriteLine(" ")
-            FileReader.WriteLine("   The files here appear to have caused one or more faults")
-            FileReader.WriteLine("in the PhoneAlert program")
+            Dim FileWriter As New IO.StreamWriter(tsTextInFile)
+            FileWriter.WriteLine("      If there are any files in this directory please")
+            FileWriter.WriteLine("contact the vendor at (555) 010-0199. You can e-mail")
+            FileWriter.WriteLine("the files to support@vendor.example.")
+            FileWriter.WriteLine(" ")
+            FileWriter.WriteLine("   Please also e-mail a copy of the PhoneAlert log file")
+            FileWriter.WriteLine("that is located here :" & mstrLogFilePath)
+            FileWriter.WriteLine(" ")
+            FileWriter.WriteLine("   The files here appear to have caused one or more faults")
+            FileWriter.WriteLine("in the PhoneAlert program")
             tsTextInFile.Flush()
-            FileReader.Close()
+            FileWriter.Close()
             tsTextInFile.Close()
         End If
 
@@ -626,7 +626,7 @@ ExitPoint:
         Dim intMaxScan As Integer
         Dim tsTextInFile As IO.FileStream
         Dim FileReader As IO.StreamReader
-        Dim strUCA_SEtmp As String = ""
+        Dim strUCASEtmp As String = ""
         Dim strTmpOptionsRec As String
         Dim intEqPos As Integer
         Dim frmErrMsgForm As New frmPseudoMsgBoxNew
@@ -661,7 +661,7 @@ ExitPoint:
             Do
                 Try
                     strTmpOptionsRec = TrimOffSpacesAndCvrtTabs(FileReader.ReadLine())
-                    strUCA_SEtmp = strTmpOptionsRec.ToUpper
+                    strUCASEtmp = strTmpOptionsRec.ToUpper
 
                     ' A record counts as a comment when its first character is "%" or "#". An
                     ' empty line gives an empty first character, which Contains also accepts, so
@@ -669,8 +669,8 @@ ExitPoint:
                     ' so they land here and are kept out of the log.
                     If gstrCommentChar.Contains(Mid(LTrim(strTmpOptionsRec), 1, 1)) _
                                             Or Len(Trim(strTmpOptionsRec)) = 0 Then
-                        If InStr(strUCA_SEtmp, mconOldCallListStartOfEntryMarkerString.ToUpper) Or
-                            InStr(strUCA_SEtmp, mstrNewCallListStartOfEntryMarkerString.ToUpper) Then
+                        If InStr(strUCASEtmp, mconOldCallListStartOfEntryMarkerString.ToUpper) Or
+                            InStr(strUCASEtmp, mstrNewCallListStartOfEntryMarkerString.ToUpper) Then
                         Else
                             LogWrite(mconstrMarkInputRecs & strTmpOptionsRec)
                         End If
@@ -685,15 +685,15 @@ ExitPoint:
                         intMaxScan = intMaxScan + 1
                         ' To facilitate only clarifying the options with long titles
                         ' removed the USE applicator refrence from output and error reporting (strOCtmpVar)
-                        If InStr(strUCA_SEtmp, "USE ") = 1 Then
-                            strUCA_SEtmp = Trim(Right(strUCA_SEtmp, Len(strUCA_SEtmp) - 4))
+                        If InStr(strUCASEtmp, "USE ") = 1 Then
+                            strUCASEtmp = Trim(Right(strUCASEtmp, Len(strUCASEtmp) - 4))
                             strTmpOptionsRec = Trim(Right(strTmpOptionsRec, Len(strTmpOptionsRec) - 4))
                         End If
 
                         ' Have to first check for the SMTP parameter record before we do any
                         ' processing of other options. All other options will need the SMTP relay
                         ' setting before being completely processed.
-                        If InStr(strUCA_SEtmp, "SMTP") = 1 Then
+                        If InStr(strUCASEtmp, "SMTP") = 1 Then
                             If bolSMTParamRecEncountered Then
                                 bolErrorFlagSet = True
                                 LogWrite(mconstrMarkInputRecs & strOCtmpVar)
@@ -702,11 +702,11 @@ ExitPoint:
                             Else
                                 bolSMTParamRecEncountered = True
                             End If
-                            SMTP_ParamProcessor(strUCA_SEtmp, strTmpOptionsRec, strOCtmpVar, bolSMTP_au_ParamEncountered, bolErrorFlagSet)
+                            SMTP_ParamProcessor(strUCASEtmp, strTmpOptionsRec, strOCtmpVar, bolSMTP_au_ParamEncountered, bolErrorFlagSet)
                         Else
                             LogWrite(mconstrMarkInputRecs & strOCtmpVar)
 
-                            If InStr(strUCA_SEtmp, "EMAIL") = 1 Then
+                            If InStr(strUCASEtmp, "EMAIL") = 1 Then
                                 ' In V23.019 and V23.020 there was a SMTP Email mod to remove the
                                 ' reference to Outlook 2000 , Outlook Express and MAPI in favor
                                 ' of a referance to the email server's official title.
@@ -717,7 +717,7 @@ ExitPoint:
                                 If strTmp <> "FROM" Then
                                     bolErrorFlagSet = True
                                     Throw New ApplicationException("Missing ""FROM"" in ""EMAIL FROM ADDRESS ="" parameter. " & vbCrLf _
-                                                                    & "Found instead: " & strUCA_SEtmp)
+                                                                    & "Found instead: " & strUCASEtmp)
                                 End If
                                 strTmp = GetToken("", intEqPos, " ").ToUpper
                                 ' Accepts ADDRESS or any prefix of it at least four letters long.
@@ -728,13 +728,13 @@ ExitPoint:
                                 If InStr("ADDRESS", Left(strTmp & "XXXXXX", Max(4, Len(strTmp)))) <> 1 Then
                                     bolErrorFlagSet = True
                                     Throw New ApplicationException("Missing ""Address"" in  ""EMAIL FROM ADDRESS ="" parameter. " & vbCrLf _
-                                                    & "Found instead: " & strUCA_SEtmp)
+                                                    & "Found instead: " & strUCASEtmp)
                                 End If
                                 strTmp = GetToken("", intEqPos, " ").ToUpper
                                 If strTmp <> "=" Then
                                     bolErrorFlagSet = True
                                     Throw New ApplicationException("Missing ""="" in  ""EMAIL FROM ADDRESS ="" parameter. " & vbCrLf _
-                                                                & "Found instead: " & strUCA_SEtmp)
+                                                                & "Found instead: " & strUCASEtmp)
                                 End If
                                 mstrSMTPfromAddr = GetToken("", intEqPos, " ")
                                 If Len(mstrSMTPfromAddr) > 0 Then
@@ -742,30 +742,30 @@ ExitPoint:
                                 Else
                                     bolErrorFlagSet = True
                                     Throw New ApplicationException("Missing ""="" in  ""EMAIL FROM ADDRESS ="" parameter. " & vbCrLf _
-                                                    & "Found instead: " & strUCA_SEtmp)
+                                                    & "Found instead: " & strUCASEtmp)
                                 End If
 
-                            ElseIf Left(strUCA_SEtmp, 5) = "DEBUG" Then
+                            ElseIf Left(strUCASEtmp, 5) = "DEBUG" Then
                                 mbolDebugging = True
                                 mintDebuggingLevel = 1
-                                strUCA_SEtmp = Right(strUCA_SEtmp, Len(strUCA_SEtmp) - 5)
-                                strUCA_SEtmp = Trim(strUCA_SEtmp)
+                                strUCASEtmp = Right(strUCASEtmp, Len(strUCASEtmp) - 5)
+                                strUCASEtmp = Trim(strUCASEtmp)
 
                                 ' "DEBUG" on its own gives level 1, and "DEBUG 3" gives level 3.
-                                If Len(strUCA_SEtmp) > 0 And IsNumeric(strUCA_SEtmp) Then
-                                    mintDebuggingLevel = CShort(strUCA_SEtmp)
+                                If Len(strUCASEtmp) > 0 And IsNumeric(strUCASEtmp) Then
+                                    mintDebuggingLevel = CShort(strUCASEtmp)
                                 End If
                                 LogWrite("*  DEBUG option SET to Level " & mintDebuggingLevel.ToString)
 
-                            ElseIf Left(strUCA_SEtmp, 3) = "LOG" _
-                                            Or Left(strUCA_SEtmp, 5) = "ALERT" _
-                                            Or Left(strUCA_SEtmp, 5) = "ALARM" Then
+                            ElseIf Left(strUCASEtmp, 3) = "LOG" _
+                                            Or Left(strUCASEtmp, 5) = "ALERT" _
+                                            Or Left(strUCASEtmp, 5) = "ALARM" Then
 
                                 If CheckFileName(strTmpOptionsRec, strTmpParamFile) Then
                                     bolErrorFlagSet = True
                                     Throw New ApplicationException("""CheckFileName"" returned an error")
                                 Else
-                                    If InStr(strUCA_SEtmp, "LOG") Then
+                                    If InStr(strUCASEtmp, "LOG") Then
                                         ' This line still goes to the old log. The path changes
                                         ' next, and the lines after it open the new file. LogWrite
                                         ' starts that file with an "Initializing Log File" line if
@@ -778,7 +778,7 @@ ExitPoint:
                                             LogWrite(.Text)
                                         End With
                                     Else
-                                        If InStr(strUCA_SEtmp, "ALERT") Or InStr(strUCA_SEtmp, "ALARM") Then
+                                        If InStr(strUCASEtmp, "ALERT") Or InStr(strUCASEtmp, "ALARM") Then
                                             LogWrite("*  ALERT file title set to " & Chr(34) & strTmpParamFile & Chr(34))
                                             mstrAlertFileName = IO.Path.GetFileName(strTmpParamFile)
                                             mstrAlertFilePath = strTmpParamFile
@@ -790,8 +790,8 @@ ExitPoint:
                                     End If
                                 End If
 
-                            ElseIf Left(strUCA_SEtmp, mconGracePeriodTimerIntervalSec) = mconKeepAliveString _
-                                            Or Left(strUCA_SEtmp, 9) = "KEEPALIVE" Then
+                            ElseIf Left(strUCASEtmp, mconGracePeriodTimerIntervalSec) = mconKeepAliveString _
+                                            Or Left(strUCASEtmp, 9) = "KEEPALIVE" Then
                                 ' 1440 minutes is 24 hours. The last-seen time is set to now, so
                                 ' the interval is counted from when the option is read.
                                 gminKeepAliveInterval = gconKeepAliveIntervalDefault
@@ -800,24 +800,24 @@ ExitPoint:
                                         & gminKeepAliveInterval.ToString & " minutes.")
                                 gtimLastKeepAliveSeen = Now
 
-                            ElseIf Left(strUCA_SEtmp, 11) = "NOEMAILBODY" Then
+                            ElseIf Left(strUCASEtmp, 11) = "NOEMAILBODY" Then
                                 mbolNoEmailBody = True
                                 LogWrite("*  NoEmailBody option set")
 
-                            ElseIf Left(strUCA_SEtmp, 9) = "NOLOGGING" Then
+                            ElseIf Left(strUCASEtmp, 9) = "NOLOGGING" Then
                                 ' This is logged before mbolNoLogging is set, because LogWrite
                                 ' writes nothing once the flag is on.
                                 LogWrite("*  the ""NoLogging"" option has been SET")
                                 frmPhoneAlert.mnuNoLogging.Checked = True
                                 mbolNoLogging = True
 
-                            ElseIf Left(strUCA_SEtmp, 19) = "NOFILESYSTEMWATCHER" Then
+                            ElseIf Left(strUCASEtmp, 19) = "NOFILESYSTEMWATCHER" Then
                                 LogWrite("*  the ""NoFileSystemWatcher"" option has been SET")
                                 frmPhoneAlert.mnuFileWatcher.Checked = False
                                 frmPhoneAlert.mnuFileWatcher.BackColor = Color.OrangeRed
                                 mbolNoFileSystemWatcher = True
 
-                            ElseIf Left(strUCA_SEtmp, 6) = "WAKEUP" Then
+                            ElseIf Left(strUCASEtmp, 6) = "WAKEUP" Then
                                 intEqPos = InStr(strTmpOptionsRec, "=")
                                 If intEqPos <= 0 Then
                                     bolErrorFlagSet = True
@@ -845,7 +845,7 @@ ExitPoint:
                             Else
                                 bolErrorFlagSet = True
                                 Throw New ApplicationException(" Error in your parameter file. Unrecognized Option, scanning:" & vbCrLf _
-                                                            & Chr(34) & strUCA_SEtmp.Split({" "c})(0) & Chr(34))
+                                                            & Chr(34) & strUCASEtmp.Split({" "c})(0) & Chr(34))
                             End If
                         End If
                     End If
@@ -872,10 +872,10 @@ ExitPoint:
                     GoTo ErrPoint
                 End Try
 
-                ' the strUCA_SEtmp.contains() function is an extension method
-                bolStartOfEntryMarkerFound = strUCA_SEtmp.Contains(mconNotificationSectionMarker, StringComparison.OrdinalIgnoreCase) _
-                                            Or strUCA_SEtmp.Contains(mconOldCallListStartOfEntryMarkerString, StringComparison.OrdinalIgnoreCase) _
-                                            Or strUCA_SEtmp.Contains(mstrNewCallListStartOfEntryMarkerString, StringComparison.OrdinalIgnoreCase)
+                ' the strUCASEtmp.contains() function is an extension method
+                bolStartOfEntryMarkerFound = strUCASEtmp.Contains(mconNotificationSectionMarker, StringComparison.OrdinalIgnoreCase) _
+                                            Or strUCASEtmp.Contains(mconOldCallListStartOfEntryMarkerString, StringComparison.OrdinalIgnoreCase) _
+                                            Or strUCASEtmp.Contains(mstrNewCallListStartOfEntryMarkerString, StringComparison.OrdinalIgnoreCase)
             Loop Until bolStartOfEntryMarkerFound Or FileReader.EndOfStream
 
 
@@ -900,7 +900,7 @@ ExitPoint:
             ' The remaining entries are syntax-checked only when the last record read was the
             ' new-format marker. The check uses a dummy message and echoes the input records to
             ' the log.
-            If InStr(strUCA_SEtmp, mstrNewCallListStartOfEntryMarkerString.ToUpper) > 0 Then
+            If InStr(strUCASEtmp, mstrNewCallListStartOfEntryMarkerString.ToUpper) > 0 Then
                 ' Then we expect to encounter a new style Notification entry
                 mbolLogInputRecords = True
                 LogWrite(" ")
