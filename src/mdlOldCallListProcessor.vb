@@ -301,14 +301,14 @@ Module mdlOldCallListProcessor
         ' Reached only when every record was read without an unexpected exception.
         If strErrMsg = "" Then
             For Each Item As String In EmailHashSetC
-                LogWrite("*  Recipient """ & Item.ToString() & """ skipped. The Alert matched a ""Not"" condition. ", False, JOB_TRACE, 0)
+                LogWrite("*  Recipient """ & Item & """ skipped. The Alert matched a ""Not"" condition. ", False, JOB_TRACE, 0)
             Next
 
             'Make sure the Send (B) and Do Not Send (C) categories are distinct, e.g., a name didn't make it into both somehow. 
             For Each Item As String In EmailHashSetC
                 ' The overlap is only logged. The address is already in the array and stays there.
                 If EmailHashSetB.Contains(Item) = True Then
-                    LogWrite("<<<<<<  ERROR: Recipient """ & Item.ToString() & """ is in both the Send And Do Not Send group. ", False, JOB_TRACE, 0)
+                    LogWrite("<<<<<<  ERROR: Recipient """ & Item & """ is in both the Send And Do Not Send group. ", False, JOB_TRACE, 0)
                     LogWrite("*  You have an inconsistent entries in the Email (or Recipient List) section of your parameter file." & vbCrLf & vbCrLf &
                              "It could be something of the form : ""NOT ALERT"" and ""ALERT"" for example.", False, JOB_TRACE, 0)
                 End If

@@ -790,7 +790,7 @@ ExitPoint:
                                     End If
                                 End If
 
-                            ElseIf Left(strUCASEtmp, mconGracePeriodTimerIntervalSec) = mconKeepAliveString _
+                            ElseIf Left(strUCASEtmp, Len(mconKeepAliveString)) = mconKeepAliveString _
                                             Or Left(strUCASEtmp, 9) = "KEEPALIVE" Then
                                 ' 1440 minutes is 24 hours. The last-seen time is set to now, so
                                 ' the interval is counted from when the option is read.
@@ -828,7 +828,6 @@ ExitPoint:
                                 If IsNumeric(Trim(Right(strTmpOptionsRec, Len(strTmpOptionsRec) - intEqPos))) Then
                                     Integer.TryParse(Trim(Right(strTmpOptionsRec,
                                              Len(strTmpOptionsRec) - intEqPos)), mintTimerMod)
-                                    tsTimingSpan = New TimeSpan
                                     tsTimingSpan = TimeSpan.FromSeconds(mintTimerMod)
                                     If tsTimingSpan.TotalDays >= 1 Then
                                         strTmp = "the maximum time allowed for the" _
@@ -1183,7 +1182,7 @@ ExitPoint:
             ' "SMTP host user sec/ret".
             Dim strMaskedRec As String = Text.RegularExpressions.Regex.Replace(strOrigInputRec, "(?i)^(.*?SMTP +\S+ +(?:PORT# +\S+ +)?(?!PORT#)\S+ +)(.+)$", Function(m) m.Groups(1).Value & New String("X"c, m.Groups(2).Length))
             If strMaskedRec.Contains("/") Then
-                Dim strArry(1) As String
+                Dim strArry() As String
                 strArry = Split(strMaskedRec, "/", 2)
                 LogWrite(mconstrMarkInputRecs & strArry(0) & " / " & New String("X"c, strArry(1).Length))
             Else
@@ -1369,10 +1368,8 @@ ExitPoint:
         ' pattern match, does not catch things like * not at the end of
         ' a string or  ? >1 time.
 
-        Dim strWildCardFlag As Boolean
-        strWildCardFlag = InStr(strFileName, "*") > 0 _
+        WildcardCheck = InStr(strFileName, "*") > 0 _
                             Or InStr(strFileName, "?") > 0
-        WildcardCheck = strWildCardFlag
     End Function
 
     Function GetFileTitle(ByRef strFileName As Object) As String

@@ -311,13 +311,13 @@ bye:
                 '    to the return value string.
                 If currentProperty.Name.Contains("PSWD") Then
                     rtnStr = rtnStr & vbTab &
-                          currentProperty.Name.ToString &
+                          currentProperty.Name &
                           " = """ &
                           "(Password will not be written to the log file)" &
                           """" & vbCrLf
                 Else
                     rtnStr = rtnStr & vbTab &
-                              currentProperty.Name.ToString &
+                              currentProperty.Name &
                               " = """ &
                               currentProperty.PropertyValue.ToString &
                              """" & vbCrLf

@@ -17,7 +17,7 @@ Public Class ParameterTests
                        "bob@example.com" & vbCrLf)
 
                 Assert.Equal(8S, ProcessParameters())
-                Assert.Equal(587, mintSMTPport)
+                Assert.Equal(intSmtpPort, mintSMTPport)
                 Assert.Equal("phonealert@example.com", mstrSMTPfromAddr)
                 Assert.Equal(3S, mintDebuggingLevel)
                 Assert.Equal("MyAlert.txt", mstrAlertFileName)
